@@ -34,7 +34,7 @@ Public Class AlignmentCommands
         Try
             'Create Alignment from a polyline
             Dim newAlignId As ObjectId = ObjectId.Null
-            Dim plineOptions As Autodesk.Civil.Land.DatabaseServices.PolylineOptions
+            Dim plineOptions As New Autodesk.Civil.Land.DatabaseServices.PolylineOptions
             plineOptions.AddCurvesBetweenTangents = True
             ' Setting this means the selected polyline is erased once the alignment has been built
             ' from it.
@@ -137,8 +137,8 @@ Public Class AlignmentCommands
             Dim pAlignment As Alignment
             Dim pDesignSpeed As DesignSpeed = Nothing
 
-            ' Open for read access
-            Dim pEntity As Autodesk.AutoCAD.DatabaseServices.Entity = CType(tr.GetObject(entRes.ObjectId, OpenMode.ForRead), Autodesk.AutoCAD.DatabaseServices.Entity)
+            ' Open for write access
+            Dim pEntity As Autodesk.AutoCAD.DatabaseServices.Entity = CType(tr.GetObject(entRes.ObjectId, OpenMode.ForWrite), Autodesk.AutoCAD.DatabaseServices.Entity)
 
             ' A pick that is not an Alignment adds no speeds and leaves the drawing unchanged.
             If TypeOf pEntity Is Alignment Then

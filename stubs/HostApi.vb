@@ -58,6 +58,7 @@ End Namespace
 Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum OpenMode
         ForRead
+        ForWrite
     End Enum
     Public Structure ObjectId
         Public Shared ReadOnly Null As ObjectId
@@ -68,6 +69,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Structure
     Public Class DBObject
         Public ObjectId As ObjectId
+        Public IsWriteEnabled As Boolean
+        Public Sub AssertWriteEnabled()
+            If Not IsWriteEnabled Then Throw New InvalidOperationException("Not open for write")
+        End Sub
     End Class
     Public Class Entity
         Inherits DBObject
@@ -101,7 +106,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     ' No undo: what a command changes stands whether it commits or not.
     Public Class Transaction
         Public Function GetObject(id As ObjectId, mode As OpenMode) As DBObject
-            Return HostApplicationServices.WorkingDatabase.Objects(id.Value)
+            Dim o = HostApplicationServices.WorkingDatabase.Objects(id.Value)
+            o.IsWriteEnabled = mode = OpenMode.ForWrite
+            Return o
         End Function
         Public Sub Commit()
         End Sub
@@ -130,11 +137,11 @@ Namespace Autodesk.Civil.DatabaseServices
 End Namespace
 
 Namespace Autodesk.Civil.Land.DatabaseServices
-    Public Structure PolylineOptions
+    Public Class PolylineOptions
         Public AddCurvesBetweenTangents As Boolean
         Public EraseExistingEntities As Boolean
         Public PlineId As ObjectId
-    End Structure
+    End Class
     Public Class AlignmentStyle
         Inherits DBObject
         Public Name As String
@@ -148,7 +155,9 @@ Namespace Autodesk.Civil.Land.DatabaseServices
     End Class
     Public Class DesignSpeedCollection
         Inherits List(Of DesignSpeed)
+        Public Owner As DBObject
         Public Overloads Function Add(station As Double, speed As Double) As DesignSpeed
+            Owner.AssertWriteEnabled()
             Dim d As New DesignSpeed With {.Station = station, .Value = speed}
             Add(d)
             Return d
@@ -162,8 +171,17 @@ Namespace Autodesk.Civil.Land.DatabaseServices
         Public ParentId As ObjectId
         Public Offset As Double
         Public StyleId As ObjectId
-        Public ReadOnly DesignSpeeds As New DesignSpeedCollection
-        Public UseDesignSpeed As Boolean
+        Public ReadOnly DesignSpeeds As New DesignSpeedCollection With {.Owner = Me}
+        Private useSpeed As Boolean
+        Public Property UseDesignSpeed As Boolean
+            Get
+                Return useSpeed
+            End Get
+            Set(value As Boolean)
+                AssertWriteEnabled()
+                useSpeed = value
+            End Set
+        End Property
 
         Public Shared Function Create(doc As CivilDocument, options As PolylineOptions, name As String, siteName As String,
                                       layerName As String, styleName As String, labelSetName As String) As ObjectId
