@@ -49,7 +49,7 @@ Public Class AlignmentCommands
             tr.Commit()
 
         Catch ex As Exception
-            ed.WriteMessage("Exception Message is  : " + ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + ex.Message)
         Finally
             'Dispose the transaction
             tr.Dispose()
@@ -106,7 +106,7 @@ Public Class AlignmentCommands
             End If
 
         Catch ex As Exception
-            ed.WriteMessage("Exception Message is  : " + ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + ex.Message)
 
         Finally
             'Dispose the transaction
@@ -171,7 +171,7 @@ Public Class AlignmentCommands
             End If
 
         Catch ex As Exception
-            ed.WriteMessage("Exception Message is  : " + ex.Message.ToString())
+            ed.WriteMessage("Exception Message is  : " + ex.Message)
 
         Finally
             'Dispose the transaction
