@@ -33,7 +33,6 @@ Public Class AlignmentCommands
 
         Try
             'Create Alignment from a polyline
-            Dim newAlignId As ObjectId = ObjectId.Null
             Dim plineOptions As New Autodesk.Civil.Land.DatabaseServices.PolylineOptions
             plineOptions.AddCurvesBetweenTangents = True
             ' Setting this means the selected polyline is erased once the alignment has been built
@@ -42,7 +41,7 @@ Public Class AlignmentCommands
             plineOptions.PlineId = pPlineId
             ' Site, layer, style and label set are passed by name. Any exception from Create lands
             ' in the Catch below, so nothing is committed.
-            newAlignId = Autodesk.Civil.Land.DatabaseServices.Alignment.Create(doc, plineOptions, "Test_Alignment", "Site 1", "0", "Design Style", "All Labels")
+            Autodesk.Civil.Land.DatabaseServices.Alignment.Create(doc, plineOptions, "Test_Alignment", "Site 1", "0", "Design Style", "All Labels")
 
             ' This is reached only if Create returned without throwing. Disposing an uncommitted
             ' transaction aborts it.
@@ -63,7 +62,6 @@ Public Class AlignmentCommands
     Public Sub CreateOffsetAlignment()
 
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
-        Dim pAlignmentId As ObjectId
         'Prompt for the entity
         Dim entOpts As New PromptEntityOptions(vbCrLf & "Select an Alignment : ")
         Dim entRes As PromptEntityResult = ed.GetEntity(entOpts)
@@ -99,7 +97,7 @@ Public Class AlignmentCommands
 
                 ' The new alignment sits 10 drawing units from the source and reuses its style, so
                 ' it shares the source's labels and display.
-                pAlignmentId = Alignment.CreateOffsetAlignment("Offset_Alignment", pAlignment.ObjectId, 10, pAlignment.StyleId)
+                Alignment.CreateOffsetAlignment("Offset_Alignment", pAlignment.ObjectId, 10, pAlignment.StyleId)
                 tr.Commit()
             Else
                 ed.WriteMessage(vbCrLf + "Selected Entity was Not an Alignment! Try Again !")

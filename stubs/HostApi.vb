@@ -61,7 +61,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ForWrite
     End Enum
     Public Structure ObjectId
-        Public Shared ReadOnly Null As ObjectId
         Public ReadOnly Value As Integer
         Public Sub New(value As Integer)
             Me.Value = value
